@@ -1,0 +1,15 @@
+Imports Microsoft.Win32
+Public Class Driver
+	<STAThread()> _
+	Public Shared Sub main(ByVal args() As String)
+		Dim TLDBoot As New QuaveVik
+		Dim dash As Object = TLDBoot.Load(args)
+		' Runs with no form; the loop lasts until Quit calls Application.Exit.
+		System.Windows.Forms.Application.Run()
+	End Sub
+
+	Private Shared Sub Dashboard_Quit()
+		System.Windows.Forms.Application.Exit()
+		End
+	End Sub
+End Class
