@@ -26,9 +26,11 @@ Public Class Legend
     End Sub
 
     ''' <summary>
-    ''' Creates the drawing panel and palette, then recomputes the entry counts.
+    ''' Creates the drawing panel, in place of the one before, and the palette, then recomputes the
+    ''' entry counts.
     ''' </summary>
     Private Sub Init()
+        If Not (_Workspace Is Nothing) Then _Workspace.Dispose()
         _Workspace = New Panel()
         _Workspace.Dock = DockStyle.Fill
         Me.Controls.Add(_Workspace)

@@ -13,7 +13,11 @@ Public Class UpdateForm
         InitializeComponent()
 
         'Add any initialization after the InitializeComponent() call
-
+        Updater = New Updater
+        mIsUpdateAvailable = AddressOf Updater.IsUpdateAvailable
+        dIsUpdateAvailableCallback = AddressOf IsUpdateAvailbleCallback
+        mUpdate = AddressOf Updater.PerformUpdate
+        dUpdateCallback = AddressOf UpdateCallback
     End Sub
 
     ''' <summary>

@@ -58,12 +58,13 @@ Public Class Updater
                                 Else
                                     ' Without a product version, the write time is compared
                                     ' with the first attribute read as a date. A file with an
-                                    ' equal or older time stays in the manifest but is not
-                                    ' counted.
+                                    ' equal or older time stays in the manifest and is counted.
                                     Dim writetime As Date = File.GetLastWriteTime(fileA)
                                     If writetime > CDate(fileEntry.Attributes(0).Value) Then
                                         appManifest.Files.Remove(fileEntry)
                                         n -= 1
+                                    Else
+                                        updateCount = updateCount + 1
                                     End If
                                 End If
 

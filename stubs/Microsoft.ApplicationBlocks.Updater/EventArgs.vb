@@ -1,0 +1,45 @@
+' Part of the stand-in for the Updater Application Block: what its events carry.
+
+Public Class ManifestEventArgs
+    Inherits EventArgs
+    Public ReadOnly Manifest As Manifest
+
+    Public Sub New(ByVal manifest As Manifest)
+        Me.Manifest = manifest
+    End Sub
+End Class
+
+Public Class DownloadStartedEventArgs
+    Inherits ManifestEventArgs
+
+    Public Sub New(ByVal manifest As Manifest)
+        MyBase.New(manifest)
+    End Sub
+End Class
+
+Public Class ActivationCompleteEventArgs
+    Inherits ManifestEventArgs
+
+    Public Sub New(ByVal manifest As Manifest)
+        MyBase.New(manifest)
+    End Sub
+End Class
+
+Public Class BaseDownloadProgressEventArgs
+    Inherits EventArgs
+    Public ReadOnly BytesTransferred As Long
+    Public ReadOnly BytesTotal As Long
+
+    Public Sub New(ByVal bytesTransferred As Long, ByVal bytesTotal As Long)
+        Me.BytesTransferred = bytesTransferred
+        Me.BytesTotal = bytesTotal
+    End Sub
+End Class
+
+Public Class DownloadProgressEventArgs
+    Inherits BaseDownloadProgressEventArgs
+
+    Public Sub New(ByVal bytesTransferred As Long, ByVal bytesTotal As Long)
+        MyBase.New(bytesTransferred, bytesTotal)
+    End Sub
+End Class
