@@ -68,11 +68,11 @@ Public Class ApplicationUpdaterManager
             tasks.Add(task)
             If Directory.Exists(task.DownloadFilesBase) Then Directory.Delete(task.DownloadFilesBase, True)
             Directory.CreateDirectory(task.DownloadFilesBase)
-            RaiseEvent DownloadStarted(Me, New DownloadStartedEventArgs(manifest))
+            RaiseEvent DownloadStarted(Me, New DownloadStartedEventArgs())
             Dim downloader As New FileDownloader(manifest.Files, deadline)
             AddHandler downloader.Progress, Sub(transferred, total) RaiseEvent DownloadProgress(Me, New DownloadProgressEventArgs(transferred, total))
             downloader.DownloadTo(task.DownloadFilesBase)
-            RaiseEvent DownloadCompleted(Me, New ManifestEventArgs(manifest))
+            RaiseEvent DownloadCompleted(Me, New ManifestEventArgs())
         Next
         _tasks = tasks.ToArray()
     End Sub
@@ -89,7 +89,7 @@ Public Class ApplicationUpdaterManager
             For Each file As FileManifest In manifest.Files
                 System.IO.File.Copy(Path.Combine(task.DownloadFilesBase, file.Source), Path.Combine(target, file.Source), True)
             Next
-            RaiseEvent ActivationCompleted(Me, New ActivationCompleteEventArgs(manifest))
+            RaiseEvent ActivationCompleted(Me, New ActivationCompleteEventArgs())
         Next
     End Sub
 

@@ -1,28 +1,16 @@
-' Part of the stand-in for the Updater Application Block: what its events carry.
+' Part of the stand-in for the Updater Application Block: what its events carry, as far as
+' 004_Updater reads it.
 
 Public Class ManifestEventArgs
     Inherits EventArgs
-    Public ReadOnly Manifest As Manifest
-
-    Public Sub New(ByVal manifest As Manifest)
-        Me.Manifest = manifest
-    End Sub
 End Class
 
 Public Class DownloadStartedEventArgs
-    Inherits ManifestEventArgs
-
-    Public Sub New(ByVal manifest As Manifest)
-        MyBase.New(manifest)
-    End Sub
+    Inherits EventArgs
 End Class
 
 Public Class ActivationCompleteEventArgs
-    Inherits ManifestEventArgs
-
-    Public Sub New(ByVal manifest As Manifest)
-        MyBase.New(manifest)
-    End Sub
+    Inherits EventArgs
 End Class
 
 Public Class BaseDownloadProgressEventArgs
