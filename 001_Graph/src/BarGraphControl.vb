@@ -100,6 +100,10 @@ Public Class BarGraphControl
 
 		' prepare the double buffering
 		Me.SetStyle(ControlStyles.DoubleBuffer Or ControlStyles.UserPaint Or ControlStyles.AllPaintingInWmPaint, True)
+
+		' Data set before Load is drawn now that the zones exist.
+		UpdateSizes()
+		CreateGraph()
 	End Sub
 
 	Public Overrides Property Data() As GraphData
@@ -181,6 +185,9 @@ Public Class BarGraphControl
 		End Get
 		Set(ByVal Value As Long)
 			_Target = Value
+			' The target counts in the scale, so the graph is drawn again.
+			UpdateSizes()
+			CreateGraph()
 		End Set
 	End Property		 ' This amount will be highlited by a red line
 
@@ -226,11 +233,19 @@ Public Class BarGraphControl
 
 
 		' Tweaking the Left Zone width according to the maxbarvalue
-		LeftZone.Width = CInt(Me.CreateGraphics.MeasureString(IIf(DataIsMoney, "$", "") & Format(MaxRound, "#,###"), Font).Width + 5)
+		Using g As Graphics = Me.CreateGraphics
+			LeftZone.Width = CInt(g.MeasureString(IIf(DataIsMoney, "$", "") & Format(MaxRound, "#,###"), Font).Width + 5)
+		End Using
 
 		' GraphZone fills whatever LeftZone leaves, so sizes are recomputed after LeftZone's
 		' width changes.
 		UpdateSizes()
+		' Disposing a bar also takes it out of GraphZone.
+		If Not Bars Is Nothing Then
+			For Each b In Bars
+				b.Dispose()
+			Next
+		End If
 		GraphZone.Controls.Clear()				 ' Clear out the population of all bars before displaying the new bars
 		Bars = New BarCollection
 
@@ -247,17 +262,17 @@ Public Class BarGraphControl
 				b.Left = CInt(Value)
 				b.Width = CInt(BarSize)
 				If Grouping = GroupBy.Columns Then
-					b.Top = CInt(GraphZone.Height - CDbl(Data.Value(BarNum, GroupNum)) * DrawScale)
-					b.Height = CInt(CDbl(Data.Value(BarNum, GroupNum)) * DrawScale)
-					b.Value = CDbl(Data.Value(BarNum, GroupNum))
+					b.Top = CInt(GraphZone.Height - CellValue(BarNum, GroupNum) * DrawScale)
+					b.Height = CInt(CellValue(BarNum, GroupNum) * DrawScale)
+					b.Value = CellValue(BarNum, GroupNum)
 					b.Row = BarNum
 					b.Col = GroupNum
 					b.Title = Data.ColHeader(BarNum)
 					b.GroupName = Data.RowHeader(GroupNum)
 				Else
-					b.Top = CInt(GraphZone.Height - CDbl(Data.Value(GroupNum, BarNum)) * DrawScale)
-					b.Height = CInt(CDbl(Data.Value(GroupNum, BarNum)) * DrawScale)
-					b.Value = CDbl(Data.Value(GroupNum, BarNum))
+					b.Top = CInt(GraphZone.Height - CellValue(GroupNum, BarNum) * DrawScale)
+					b.Height = CInt(CellValue(GroupNum, BarNum) * DrawScale)
+					b.Value = CellValue(GroupNum, BarNum)
 					b.Row = GroupNum
 					b.Col = BarNum
 					b.Title = Data.RowHeader(BarNum)
@@ -318,11 +333,11 @@ Public Class BarGraphControl
 					b.Left = CInt(Value)
 					b.Width = CInt(BarSize)
 					If Grouping = GroupBy.Columns Then
-						b.Top = CInt(GraphZone.Height - CDbl(Data.Value(BarNum, GroupNum)) * DrawScale)
-						b.Height = CInt(CDbl(Data.Value(BarNum, GroupNum)) * DrawScale)
+						b.Top = CInt(GraphZone.Height - CellValue(BarNum, GroupNum) * DrawScale)
+						b.Height = CInt(CellValue(BarNum, GroupNum) * DrawScale)
 					Else
-						b.Top = CInt(GraphZone.Height - CDbl(Data.Value(GroupNum, BarNum)) * DrawScale)
-						b.Height = CInt(CDbl(Data.Value(GroupNum, BarNum)) * DrawScale)
+						b.Top = CInt(GraphZone.Height - CellValue(GroupNum, BarNum) * DrawScale)
+						b.Height = CInt(CellValue(GroupNum, BarNum) * DrawScale)
 					End If
 
 					' Advance the X display by the size of one bar for easy display
@@ -467,14 +482,18 @@ Public Class BarGraphControl
 					' distance from the top in pixels. Any failure while drawing the line is
 					' swallowed so the rest of the paint proceeds.
 					Dim Dimension As Integer = CInt(MaxRound * Me.DrawScale - Me.Target * Me.DrawScale)
-					e.DrawLine(New Pen(Color.Red, 1.5), 0, Dimension, GraphZone.Width * XDrawScale, Dimension)
-					e.DrawLine(New Pen(Color.FromArgb(255, 255, 150, 100), 1.5), 0, Dimension + 1, GraphZone.Width * XDrawScale, Dimension + 1)
+					Using RedPen As New Pen(Color.Red, 1.5), LightPen As New Pen(Color.FromArgb(255, 255, 150, 100), 1.5)
+						e.DrawLine(RedPen, 0, Dimension, GraphZone.Width * XDrawScale, Dimension)
+						e.DrawLine(LightPen, 0, Dimension + 1, GraphZone.Width * XDrawScale, Dimension + 1)
+					End Using
 				Catch
 				End Try
 			Else
 				Try
 					Dim Dimension As Integer = CInt(MaxRound * DrawScale - Me.Target * DrawScale)
-					e.DrawLine(New Pen(Color.Red, 1.5), 0, Dimension, GraphZone.Width * XDrawScale - LeftZone.Width, Dimension)
+					Using RedPen As New Pen(Color.Red, 1.5)
+						e.DrawLine(RedPen, 0, Dimension, GraphZone.Width * XDrawScale - LeftZone.Width, Dimension)
+					End Using
 				Catch
 				End Try
 			End If

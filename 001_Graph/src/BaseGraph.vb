@@ -48,6 +48,14 @@ Partial Public Class BaseGraph
     End Property
 
     ''' <summary>
+    ''' A value cell as a number. A cell of text counts as 0, as the bar graph's scale skips it.
+    ''' </summary>
+    Protected Function CellValue(ByVal RowIndex As Long, ByVal ColIndex As Long) As Double
+        If IsNumeric(Data.Value(RowIndex, ColIndex)) Then Return CDbl(Data.Value(RowIndex, ColIndex))
+        Return 0
+    End Function
+
+    ''' <summary>
     ''' Visual Basic lets only the declaring class raise its events, so subclasses raise them
     ''' through these methods.
     ''' </summary>

@@ -227,12 +227,12 @@ Public Class GraphControl
 
     End Function
     ''' <summary>
-    ''' The graph starts at the top margin, and the legend starts at the three-quarter mark on the
-    ''' same top line.
+    ''' The graph starts at the top margin, and the legend fills the last quarter from the
+    ''' three-quarter mark on the same top line.
     ''' </summary>
     Private Sub PrintDoc_PrintPage(ByVal sender As Object, ByVal e As System.Drawing.Printing.PrintPageEventArgs) Handles PrintDoc.PrintPage
         Dim TotalHeight As Integer = Graph.Print(e, e.Graphics, e.MarginBounds.Left, e.MarginBounds.Top, IIf(ShowLegend = True, e.MarginBounds.Width / 4 * 3, e.MarginBounds.Width))
-        If ShowLegend = True Then Legend.Print(e, e.Graphics, e.MarginBounds.Left + e.MarginBounds.Width / 4 * 3, e.MarginBounds.Top, e.MarginBounds.Width / 4 * 3)
+        If ShowLegend = True Then Legend.Print(e, e.Graphics, e.MarginBounds.Left + e.MarginBounds.Width / 4 * 3, e.MarginBounds.Top, e.MarginBounds.Width / 4)
     End Sub
 
 #End Region

@@ -139,7 +139,10 @@ Public Class Legend
                 ' Shifts the origin to the print position so entries are laid out from 0,0.
                 g.TranslateTransform(XPrintPosition, YPrintPosition)
                 For i As Integer = 1 To NumBarsInGroup
-                    g.FillRectangle(New SolidBrush(Colors(i - 1)), New Rectangle(0, CInt(ItemHeight * (i - 1) + 10), CInt(boxWidth), CInt(boxWidth)))
+                    ' The same colour as the entry's box on screen.
+                    Using brush As New SolidBrush(Colors((i - 1) Mod (Colors.Length - 1)))
+                        g.FillRectangle(brush, New Rectangle(0, CInt(ItemHeight * (i - 1) + 10), CInt(boxWidth), CInt(boxWidth)))
+                    End Using
                     Dim strFormat As New StringFormat()
                     ' Boxes under 7 units get a 7.25 font instead of 8.
                     Dim font As New Font(Me.Font.FontFamily, CSng(IIf(boxWidth < 7, 7.25, 8)), FontStyle.Regular, Me.Font.Unit)
@@ -150,6 +153,8 @@ Public Class Legend
                         s = Data.ColHeader(i)
                     End If
                     g.DrawString(s, font, Brushes.Black, New RectangleF(20, ItemHeight * (i - 1) + 10, MaxWidth - 15, ItemHeight), strFormat)
+                    font.Dispose()
+                    strFormat.Dispose()
                 Next i
 
             End If

@@ -59,6 +59,8 @@ Public Class PieGraphControl
         Colors(15) = Color.DimGray
         Colors(16) = Color.Black
         Me.SetStyle(ControlStyles.DoubleBuffer Or ControlStyles.AllPaintingInWmPaint Or ControlStyles.UserPaint, True)
+        ' Data set before Load is totalled now that GraphZone exists.
+        UpdateSizes()
     End Sub
 
     Public Overrides Property Data() As GraphData
@@ -120,18 +122,18 @@ Public Class PieGraphControl
                 For P As Integer = 1 To NumPieces
                     For i As Integer = 1 To NumItems
                         If Grouping = BaseGraph.GroupBy.Rows Then
-                            Sum += CDbl(Data.Value(P, i))
+                            Sum += CellValue(P, i)
                         Else
-                            Sum += CDbl(Data.Value(i, P))
+                            Sum += CellValue(i, P)
                         End If
                     Next i
                 Next P
                 For P As Integer = 1 To NumPieces
                     For i As Integer = 1 To NumItems
                         If Grouping = BaseGraph.GroupBy.Rows Then
-                            SubSum += CDbl(Data.Value(P, i))
+                            SubSum += CellValue(P, i)
                         Else
-                            SubSum += CDbl(Data.Value(i, P))
+                            SubSum += CellValue(i, P)
                         End If
                     Next i
                     ' If every value is zero, 0/0 gives NaN, which fails the later Percent tests,
@@ -152,6 +154,7 @@ Public Class PieGraphControl
         ' Square pie inset 10 pixels; a 300 by 200 panel gives a 180 pixel pie. Panels under 20
         ' pixels give a size of zero or less, which both drawing steps skip.
         CreateGraph(e, New Point(10, 10), Math.Min(GraphZone.Width, GraphZone.Height) - 20)
+        e.Dispose()
     End Sub
 
     Private Sub CreateGraph(ByVal e As Graphics, ByVal Location As Point, ByVal Size As Integer)
@@ -179,7 +182,9 @@ Public Class PieGraphControl
     Private Sub DrawPiece(ByVal e As Graphics, ByVal Location As Point, ByVal Size As Integer, ByVal Piece As Piece, ByVal ArcStart As Single, ByVal Color As Color)
         e.SmoothingMode = Drawing2D.SmoothingMode.AntiAlias
         If Piece.Percent > 0 AndAlso Size > 0 Then
-            e.FillPie(New SolidBrush(Color), New Rectangle(Location.X, Location.Y, Size, Size), ArcStart, Piece.Percent * 360)
+            Using SliceBrush As New SolidBrush(Color)
+                e.FillPie(SliceBrush, New Rectangle(Location.X, Location.Y, Size, Size), ArcStart, Piece.Percent * 360)
+            End Using
             e.DrawPie(Pens.Black, New Rectangle(Location.X, Location.Y, Size, Size), ArcStart, Piece.Percent * 360)
             Dim MidAngle As Single = CSng((ArcStart + Piece.Percent * 360 / 2) * (Math.PI / 180))
         End If

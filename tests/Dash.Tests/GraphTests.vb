@@ -10,9 +10,11 @@ Public Class GraphTests
     Private ReadOnly _window As New Form With {.Width = 640, .Height = 400}
     Private ReadOnly _chart As New GraphControl With {.Dock = DockStyle.Fill, .ShowLegend = True}
 
+    ''' <summary>
+    ''' Each test shows the window itself, after what it sets up before the controls load.
+    ''' </summary>
     Public Sub New()
         _window.Controls.Add(_chart)
-        _window.Show()
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
@@ -45,8 +47,8 @@ Public Class GraphTests
         Return _chart.Legend.Controls(0).Controls.OfType(Of Label)().Select(Function(l) l.Text).ToArray()
     End Function
 
-    Private Shared Sub Raise(ByVal target As Control, ByVal handler As String, ByVal e As EventArgs)
-        GetType(Control).GetMethod(handler, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(target, {e})
+    Private Shared Sub Raise(ByVal target As Object, ByVal handler As String, ByVal e As EventArgs)
+        target.GetType().GetMethod(handler, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(target, {e})
     End Sub
 
     Private Shared Function IsColor(ByVal pixel As Color, ByVal expected As Color) As Boolean
@@ -89,16 +91,23 @@ Public Class GraphTests
 
     <Fact>
     Public Sub BarGraphDrawsABarACellAndRegroups()
-        _chart.Data = Table()
+        ' Data set before the window shows is drawn once the graph loads; a cell of text is no bar.
+        Dim data As GraphData = Table()
+        data.Value(1, 2) = "n/a"
+        _chart.Data = data
+        _window.Show()
 
         ' By columns: a group a column, a bar a row, and the legend lists the rows.
         Assert.NotNull(Bar("2a3"))
         Assert.Null(Bar("3a1"))
         Assert.InRange(Bar("1a3").Height / Bar("1a1").Height, 2.8, 3.2)
+        Assert.Equal(0, Bar("2a1").Height)
         Assert.Equal({"Q1", "Q2", "Q3"}, LegendTexts())
+        Dim before As Control = Bar("1a1")
 
         _chart.Grouping = GraphControl.GroupBy.Rows
 
+        Assert.True(before.IsDisposed)
         Assert.NotNull(Bar("3a2"))
         Assert.Null(Bar("1a3"))
         Assert.InRange(Bar("3a1").Height / Bar("3a2").Height, 2.8, 3.2)
@@ -111,13 +120,17 @@ Public Class GraphTests
 
     <Fact>
     Public Sub PieGraphDrawsASliceAColumnWithTheLegendListingThem()
+        ' All set before the window shows, as a form would set it up; a cell of text counts as 0.
+        Dim data As GraphData = Table()
+        data.Value(1, 2) = "n/a"
         _chart.Graph = New PieGraphControl
         _chart.Grouping = GraphControl.GroupBy.Columns
-        _chart.Data = Table()
+        _chart.Data = data
+        _window.Show()
 
         Assert.Equal(Legend.GroupBy.Rows, _chart.Legend.Grouping)
         Assert.Equal({"Alex", "Sam"}, LegendTexts())
-        ' Alex has 60 of 80, three quarters clockwise from east; Sam the upper right quarter.
+        ' Alex has 60 of 75, four fifths clockwise from east; Sam the rest, in the upper right.
         Using page As New Bitmap(400, 200), g As Graphics = Graphics.FromImage(page)
             g.Clear(Color.White)
             Dim e As New PrintPageEventArgs(g, New Rectangle(0, 0, 400, 200), New Rectangle(0, 0, 400, 200), Nothing)
@@ -129,6 +142,7 @@ Public Class GraphTests
 
     <Fact>
     Public Sub ClickMoveAndLeaveOnABarRaiseGraphControlEventsWithItsCell()
+        _window.Show()
         _chart.Data = Table()
         Dim seen As New List(Of String)
         Dim clicked As ClickEventArg = Nothing
@@ -153,7 +167,10 @@ Public Class GraphTests
 
     <Fact>
     Public Sub PrintingDrawsGraphTargetAndLegendOrAsksForAnotherPage()
-        _chart.Data = Table()
+        _window.Show()
+        Dim data As GraphData = Table()
+        data.ColHeader(1) = "First quarter of the year, before the spring sales"
+        _chart.Data = data
         CType(_chart.Graph, BarGraphControl).Target = 23
         Using page As New Bitmap(850, 1100), g As Graphics = Graphics.FromImage(page)
             g.Clear(Color.White)
@@ -176,11 +193,21 @@ Public Class GraphTests
             Assert.Equal(950, y)
             Assert.True(e.HasMorePages)
             Assert.Equal(Color.White.ToArgb(), page.GetPixel(673, 963).ToArgb())
+
+            ' The document's own page: the legend's long label wraps within the right margin.
+            Using wide As New Bitmap(1100, 1100), pageGraphics As Graphics = Graphics.FromImage(wide)
+                pageGraphics.Clear(Color.White)
+                Raise(_chart.PrintDoc, "OnPrintPage", New PrintPageEventArgs(pageGraphics, e.MarginBounds, New Rectangle(0, 0, 1100, 1100), Nothing))
+
+                Assert.True(IsColor(wide.GetPixel(653, 63), Color.Red))
+                Assert.True(Enumerable.Range(860, 240).All(Function(x) Enumerable.Range(50, 150).All(Function(row) wide.GetPixel(x, row).ToArgb() = Color.White.ToArgb())))
+            End Using
         End Using
     End Sub
 
     <Fact>
     Public Sub PrintingACollapsedGraphPrintsANotice()
+        _window.Show()
         _chart.Data = Table()
         _chart.Dock = DockStyle.None
         _chart.Size = Size.Empty
@@ -197,6 +224,7 @@ Public Class GraphTests
 
     <Fact>
     Public Sub LoadDefaultDataFillsQuartersForAlexAndSamWithTheirTotals()
+        _window.Show()
         _chart.LoadDefaultData()
         Dim data As GraphData = _chart.Data
 
