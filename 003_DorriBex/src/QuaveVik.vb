@@ -17,12 +17,15 @@ Public Class QuaveVik
 		Try
 			Dim reg As RegistryKey
 
-			Dim targetDir As String
+			Dim targetDir As String = ""
 
 			reg = Registry.LocalMachine.OpenSubKey("SOFTWARE\\ACT\\INSTALL", False)
-			targetDir = CType(reg.GetValue("TLDInstall"), String)
-			' A blank or missing value leaves the path empty; File.Exists rejects it, so the
-			' default applies.
+			If Not reg Is Nothing Then
+				targetDir = CType(reg.GetValue("TLDInstall"), String)
+				reg.Close()
+			End If
+			' A missing key, or a blank or missing value, leaves the path empty; File.Exists
+			' rejects it, so the default applies.
 			If Trim(targetDir$) <> "" Then
 				' For example, D:\Apps becomes D:\Apps\WelvoViaDash.dll.
 				_mainAssemblyPathFileName = targetDir & "\" & _mainAssemblyFileName

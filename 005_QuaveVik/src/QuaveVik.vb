@@ -20,10 +20,14 @@ Public Class QuaveVik
     Private instance As Object
     Public Sub New()
         Try
-            ' A missing key or value throws here; the message shows, the path stays empty, and
-            ' LoadPlugin later loads nothing.
+            ' A missing key, or a blank or missing value, leaves the path empty, so the default
+            ' path applies.
             Dim actreg As Microsoft.Win32.RegistryKey = Registry.LocalMachine.OpenSubKey("SOFTWARE\\ACT\\INSTALL", False)
-            Dim deltreePath As String = actreg.GetValue("TLDInstall")
+            Dim deltreePath As String = ""
+            If Not actreg Is Nothing Then
+                deltreePath = actreg.GetValue("TLDInstall")
+                actreg.Close()
+            End If
             If Trim(deltreePath) <> "" Then
                 _mainAssemblyPathFileName = deltreePath + "\" + _mainAssemblyFileName
             End If
