@@ -74,6 +74,11 @@ Public Class UpdateForm
     End Sub
 
     Private Sub IsUpdateAvailbleCallback(ByVal ar As IAsyncResult)
+        ' The check ends on a worker thread; the controls are set on the form's own.
+        If Me.InvokeRequired Then
+            Me.Invoke(dIsUpdateAvailableCallback, ar)
+            Return
+        End If
         ' EndInvoke rethrows any exception raised by the check.
         Dim b As Boolean = mIsUpdateAvailable.EndInvoke(ar)
         btnUpdate.Enabled = b
@@ -86,6 +91,11 @@ Public Class UpdateForm
     End Sub
 
     Private Sub UpdateCallback(ByVal ar As IAsyncResult)
+        ' The update ends on a worker thread; the form is closed on its own.
+        If Me.InvokeRequired Then
+            Me.Invoke(dUpdateCallback, ar)
+            Return
+        End If
         Dim b As Boolean = mUpdate.EndInvoke(ar)
         MsgBox("The update will be complete when the black window closes.  This update application will close automatically when done.")
         ' Closing this form ends Application.Run, or ShowDialog when started from Driver.
@@ -93,12 +103,21 @@ Public Class UpdateForm
     End Sub
 
     Private Sub updaterManager_DownloadStarted(ByVal sender As Object, ByVal e As Microsoft.ApplicationBlocks.Updater.DownloadStartedEventArgs) Handles Updater.DownloadStarted
+        ' The download events come on the update's worker thread.
+        If Me.InvokeRequired Then
+            Me.Invoke(New Action(Of Object, DownloadStartedEventArgs)(AddressOf updaterManager_DownloadStarted), sender, e)
+            Return
+        End If
         pbUpdate.Visible = True
         pbUpdate.Maximum = 100
         pbUpdate.Value = 0
     End Sub
 
     Private Sub updaterManager_DownloadProgress(ByVal sender As Object, ByVal e As Microsoft.ApplicationBlocks.Updater.DownloadProgressEventArgs) Handles Updater.DownloadProgress
+        If Me.InvokeRequired Then
+            Me.Invoke(New Action(Of Object, DownloadProgressEventArgs)(AddressOf updaterManager_DownloadProgress), sender, e)
+            Return
+        End If
         ' / divides as Double, so 512 of 2048 bytes gives 0.25, shown as 25%. CInt rounds half to
         ' even, so 12.5 becomes 12. A zero total makes CInt throw.
         lblProgress.Text = CStr(CInt((CType(e, Microsoft.ApplicationBlocks.Updater.BaseDownloadProgressEventArgs).BytesTransferred / CType(e, Microsoft.ApplicationBlocks.Updater.BaseDownloadProgressEventArgs).BytesTotal) * 100)) + "%"

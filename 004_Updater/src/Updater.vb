@@ -39,17 +39,20 @@ Public Class Updater
                             ' still runs the original count.
                             fileEntry = appManifest.Files(n)
                             Dim location As String = appManifest.Application.Location
-                            ' Each "." in the manifest location is replaced by the
+                            ' A relative manifest location, such as ".", is taken from the
                             ' executable's folder.
-                            location = location.Replace(".", Path.GetDirectoryName(System.Windows.Forms.Application.ExecutablePath))
+                            location = Path.Combine(Path.GetDirectoryName(System.Windows.Forms.Application.ExecutablePath), location)
                             fileA = location + "\" + fileEntry.Source
                             If (File.Exists(fileA)) Then
                                 Dim versionA As String = Diagnostics.FileVersionInfo.GetVersionInfo(location + "\" + fileEntry.Source).ProductVersion
                                 If versionA <> "" Then
-                                    ' The first attribute is compared as text with the local
-                                    ' product version; a local file at or above it is dropped
-                                    ' from the download.
-                                    If versionA >= fileEntry.Attributes(0).Value Then
+                                    ' The first attribute is compared with the local product
+                                    ' version, as version numbers where both are, else as text;
+                                    ' a local file at or above it is dropped from the download.
+                                    Dim localVersion As Version = Nothing, listedVersion As Version = Nothing
+                                    Dim isCurrent As Boolean = versionA >= fileEntry.Attributes(0).Value
+                                    If Version.TryParse(versionA, localVersion) AndAlso Version.TryParse(fileEntry.Attributes(0).Value, listedVersion) Then isCurrent = localVersion >= listedVersion
+                                    If isCurrent Then
                                         appManifest.Files.Remove(fileEntry)
                                         n -= 1
                                     Else

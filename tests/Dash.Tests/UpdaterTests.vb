@@ -1,9 +1,11 @@
 Imports System.IO
+Imports System.Reflection
 Imports System.Threading
 
 ''' <summary>
 ''' Serves a manifest and its files from the folder that App.config's UpdateURL names; the
-''' application's location is another folder beside it.
+''' application's location is another folder beside it. The form's work ends on worker threads:
+''' Mono refuses a control touched from one only while CheckForIllegalCrossThreadCalls is set.
 ''' </summary>
 Public Class UpdaterTests
     Implements IDisposable
@@ -12,13 +14,16 @@ Public Class UpdaterTests
     Private ReadOnly _app As String = Path.Combine(_folder, "app")
     Private ReadOnly _served As String = Path.Combine(_folder, "served")
     Private ReadOnly _entries As New List(Of String)
+    Private ReadOnly _checkedBefore As Boolean = Control.CheckForIllegalCrossThreadCalls
 
     Public Sub New()
         Directory.CreateDirectory(_app)
         Directory.CreateDirectory(_served)
+        Control.CheckForIllegalCrossThreadCalls = True
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
+        Control.CheckForIllegalCrossThreadCalls = _checkedBefore
         Directory.Delete(_folder, True)
     End Sub
 
@@ -91,11 +96,12 @@ Public Class UpdaterTests
         Dim library As String = GetType(Graph.GraphData).Assembly.Location
         Dim localVersion As String = FileVersionInfo.GetVersionInfo(library).ProductVersion
         File.Copy(library, Path.Combine(_app, "Current.dll"))
-        File.Copy(library, Path.Combine(_app, "Behind.dll"))
+        ' Mono's mscorlib is 4.6.57.0: behind 10.0.0.0, though "4" sorts after "1" as text.
+        File.Copy(GetType(Object).Assembly.Location, Path.Combine(_app, "Behind.dll"))
         PlaceLocally("newer.txt", New Date(2005, 1, 1))
         PlaceLocally("older.txt", New Date(2001, 1, 1))
         Serve("Current.dll", {1}, "version=""" & localVersion & """")
-        Serve("Behind.dll", {1}, "version=""~""")
+        Serve("Behind.dll", {1}, "version=""10.0.0.0""")
         Serve("newer.txt", {1}, "date=""2002-01-01""")
         Serve("older.txt", {1}, "date=""2002-01-01""")
         Dim updater As New Updater.Updater()
@@ -130,18 +136,26 @@ Public Class UpdaterTests
         Call New Random(7).NextBytes(content)
         Serve("WelvoViaDash.dll", content, "version=""2.0.0.0""")
         Serve("Reports.dat", {4, 5, 6}, "date=""2002-01-01""")
-        Dim updater As New Updater.Updater()
-        Dim progress As New List(Of Long)
-        AddHandler updater.DownloadProgress, Sub(sender, e) progress.Add(CType(e, Microsoft.ApplicationBlocks.Updater.BaseDownloadProgressEventArgs).BytesTransferred * 100 \ CType(e, Microsoft.ApplicationBlocks.Updater.BaseDownloadProgressEventArgs).BytesTotal)
-        Assert.True(updater.IsUpdateAvailable())
+        Using form As New Updater.UpdateForm()
+            form.Show()
+            ' The form's own Updater, run off the UI thread as Update runs it, less the closing box.
+            Dim updater As Updater.Updater = CType(GetType(Updater.UpdateForm).GetProperty("Updater", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(form), Updater.Updater)
+            Dim progress As New List(Of Long)
+            AddHandler updater.DownloadProgress, Sub(sender, e) progress.Add(CType(e, Microsoft.ApplicationBlocks.Updater.BaseDownloadProgressEventArgs).BytesTransferred * 100 \ CType(e, Microsoft.ApplicationBlocks.Updater.BaseDownloadProgressEventArgs).BytesTotal)
+            Assert.True(updater.IsUpdateAvailable())
 
-        Assert.True(updater.PerformUpdate())
+            Dim update As Task(Of Boolean) = Task.Run(Function() updater.PerformUpdate())
+            WaitFor(Function() update.IsCompleted)
 
-        Assert.Equal(content, File.ReadAllBytes(Path.Combine(_app, "WelvoViaDash.dll")))
-        Assert.Equal(New Byte() {4, 5, 6}, File.ReadAllBytes(Path.Combine(_app, "Reports.dat")))
-        Assert.True(progress.Count > 2)
-        Assert.Equal(100, progress.Last())
-        Assert.True(progress.First() < 100)
+            Assert.True(update.Result)
+            Assert.Equal(content, File.ReadAllBytes(Path.Combine(_app, "WelvoViaDash.dll")))
+            Assert.Equal(New Byte() {4, 5, 6}, File.ReadAllBytes(Path.Combine(_app, "Reports.dat")))
+            Assert.True(progress.Count > 2)
+            Assert.Equal(100, progress.Last())
+            Assert.True(progress.First() < 100)
+            Assert.Equal(100, CType(form.Controls("pbUpdate"), ProgressBar).Value)
+            Assert.Equal("100%", form.Controls("lblProgress").Text)
+        End Using
     End Sub
 
 End Class
