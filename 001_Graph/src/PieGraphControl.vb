@@ -29,7 +29,7 @@ Public Class PieGraphControl
         End Sub
     End Class
 
-    Private Sub BarGraphControl_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub PieGraphControl_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Workspace = New Panel()
         GraphZone = New Panel()
 
@@ -186,7 +186,6 @@ Public Class PieGraphControl
                 e.FillPie(SliceBrush, New Rectangle(Location.X, Location.Y, Size, Size), ArcStart, Piece.Percent * 360)
             End Using
             e.DrawPie(Pens.Black, New Rectangle(Location.X, Location.Y, Size, Size), ArcStart, Piece.Percent * 360)
-            Dim MidAngle As Single = CSng((ArcStart + Piece.Percent * 360 / 2) * (Math.PI / 180))
         End If
     End Sub
 
@@ -205,7 +204,7 @@ Public Class PieGraphControl
         End If
     End Sub
 
-    Private Sub BarGraphControl_Resize(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Resize
+    Private Sub PieGraphControl_Resize(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Resize
         CreateGraphOnScreen()
     End Sub
 
