@@ -166,12 +166,11 @@ Public Class BarGraphControl
 			If Not LeftZone Is Nothing Then LeftZone.BackColor = Value
 			If Not BottomZone Is Nothing Then BottomZone.BackColor = Value
 
-			' _Workspace is the field behind the WithEvents Workspace. All panels are created
-			' together in Load, so once it exists the others do. This setter can run before
-			' Load, when they are all Nothing. GraphZone gets no color of its own and shows
-			' Workspace's.
-			If Not _Workspace Is Nothing Then
-				_Workspace.BackColor = Value
+			' All panels are created together in Load, so once Workspace exists the others do.
+			' This setter can run before Load, when they are all Nothing. GraphZone gets no
+			' color of its own and shows Workspace's.
+			If Not Workspace Is Nothing Then
+				Workspace.BackColor = Value
 				GraphZone.Invalidate()
 				LeftZone.Invalidate()
 				BottomZone.Invalidate()
@@ -438,13 +437,13 @@ Public Class BarGraphControl
 		PaintGraphZone(e.Graphics, False)
 	End Sub
 
-	Private Function PaintGraphZone(ByRef e As Graphics, ByVal IsPrint As Boolean)
+	Private Sub PaintGraphZone(ByRef e As Graphics, ByVal IsPrint As Boolean)
 		PaintGraphZone(e, 1, DrawScale, IsPrint)
 		PaintBorder(e, 1, DrawScale, IsPrint)
-	End Function
+	End Sub
 
-	Private Function PaintGraphZone(ByRef e As Graphics, ByVal XDrawScale As Single, ByVal DrawScale As Single, ByVal IsPrint As Boolean)
-		Dim NumDivisions As Integer, str As String, strr As String
+	Private Sub PaintGraphZone(ByRef e As Graphics, ByVal XDrawScale As Single, ByVal DrawScale As Single, ByVal IsPrint As Boolean)
+		Dim NumDivisions As Integer
 		' The digit checks below read the second character of MaxRound, so it needs at least
 		' two digits.
 		If MaxRound <= 10 Then MaxRound = 10
@@ -452,11 +451,9 @@ Public Class BarGraphControl
 		' 3, raised to 5 divisions of 300. 4500 gives 9 divisions of 500, 8000 gives 8
 		' divisions of 1000, and 10 or 100 give first digit 1, so 10 divisions.
 		If CStr(MaxRound).Substring(1, 1) <> "0" Then
-			str = CStr(MaxRound / 5)
-			NumDivisions = CInt(str.Substring(0, 1))
+			NumDivisions = CInt(CStr(MaxRound / 5).Substring(0, 1))
 		Else
-			strr = CStr(MaxRound / 10)
-			NumDivisions = CInt(strr.Substring(0, 1))
+			NumDivisions = CInt(CStr(MaxRound / 10).Substring(0, 1))
 		End If
 		If NumDivisions = 1 Then NumDivisions = 10
 		If NumDivisions < 5 Then NumDivisions = 5
@@ -499,7 +496,7 @@ Public Class BarGraphControl
 			End If
 		End If
 
-	End Function
+	End Sub
 
 	Private Sub PaintBorder(ByRef e As Graphics, ByVal XDrawScale As Single, ByVal DrawScale As Single, ByVal IsPrint As Boolean)
 		If Not IsPrint Then
@@ -518,16 +515,14 @@ Public Class BarGraphControl
 	End Sub
 
 	Private Sub PaintLeftZone(ByRef e As Graphics, ByVal DrawScale As Single) ' Draws the numberline for the left panel
-		Dim NumDivisions As Integer, str As String, strr As String
+		Dim NumDivisions As Integer
 		If Data Is Nothing Then Exit Sub
 		' This must stay the same rule as in PaintGraphZone, or the labels drift away from the
 		' grid lines.
 		If CStr(MaxRound).Substring(1, 1) <> "0" Then
-			str = CStr(MaxRound / 5)
-			NumDivisions = CInt(str.Substring(0, 1))
+			NumDivisions = CInt(CStr(MaxRound / 5).Substring(0, 1))
 		Else
-			strr = CStr(MaxRound / 10)
-			NumDivisions = CInt(strr.Substring(0, 1))
+			NumDivisions = CInt(CStr(MaxRound / 10).Substring(0, 1))
 		End If
 		If NumDivisions = 1 Then NumDivisions = 10
 		If NumDivisions < 5 Then NumDivisions = 5
@@ -592,9 +587,6 @@ Public Class BarGraphControl
 			If .Width <= 1 Then Exit Sub
 			If .Height <= 1 Then Exit Sub
 			Dim BrushesLeft, BrushesRight As LinearGradientBrush
-			Dim Scrollbarwidth As Integer = 30
-			Dim r, g, b As Byte
-			r = .BackColor.R : g = .BackColor.G : b = .BackColor.B
 			' Converts the on-screen height back to a value and then to the requested scale.
 			' At 0.2 on screen a 200 px bar is 1000, which prints at 140/1500 as about 93 px.
 			' The extra 0.5 px on the left half covers the seam between the halves.
