@@ -63,18 +63,18 @@ Public Class GraphData
     End Property
 
     Public Function AddRow() As ArrayList
-        Dim ColIndex As Long
-        ' ArrayList.Add returns the new row's index, held in ColIndex. Cell 0 starts as an empty
+        Dim RowIndex As Long
+        ' ArrayList.Add returns the new row's index, held in RowIndex. Cell 0 starts as an empty
         ' label and the value cells start as Integer 0.
-        ColIndex = _Rows.Add(New ArrayList(CInt(NumColumns)))
-        Row(ColIndex).Add("")
+        RowIndex = _Rows.Add(New ArrayList(CInt(NumColumns)))
+        Row(RowIndex).Add("")
 
         For y As Long = 1 To NumColumns - 1
-            Row(ColIndex).Add(0)
+            Row(RowIndex).Add(0)
         Next
 
         ' The live row is returned, so changes to it change the table.
-        Return Row(ColIndex)
+        Return Row(RowIndex)
     End Function
 
     ''' <summary>
