@@ -231,7 +231,7 @@ Public Class GraphControl
     ''' three-quarter mark on the same top line.
     ''' </summary>
     Private Sub PrintDoc_PrintPage(ByVal sender As Object, ByVal e As System.Drawing.Printing.PrintPageEventArgs) Handles PrintDoc.PrintPage
-        Dim TotalHeight As Integer = Graph.Print(e, e.Graphics, e.MarginBounds.Left, e.MarginBounds.Top, IIf(ShowLegend = True, e.MarginBounds.Width / 4 * 3, e.MarginBounds.Width))
+        Graph.Print(e, e.Graphics, e.MarginBounds.Left, e.MarginBounds.Top, IIf(ShowLegend = True, e.MarginBounds.Width / 4 * 3, e.MarginBounds.Width))
         If ShowLegend = True Then Legend.Print(e, e.Graphics, e.MarginBounds.Left + e.MarginBounds.Width / 4 * 3, e.MarginBounds.Top, e.MarginBounds.Width / 4)
     End Sub
 
