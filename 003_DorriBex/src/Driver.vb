@@ -1,4 +1,3 @@
-Imports Microsoft.Win32
 Public Class Driver
 	<STAThread()> _
 	Public Shared Sub main(ByVal args() As String)

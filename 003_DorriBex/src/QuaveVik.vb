@@ -10,7 +10,7 @@ Public Class QuaveVik
 	Dim _mainAssemblyDefaultPathFileName As String = _
 		"C:\Program Files\" & _applicationCompany & "\" & _applicationName & "\" & _mainAssemblyFileName
 	Dim _mainAssemblyPathFileName As String = ""
-	Dim _mainAssembly As [Assembly]
+	Dim _mainAssembly As Assembly
 	Dim instance As Object
 
 	Public Function Load(ByVal args() As String) As Object
@@ -26,7 +26,7 @@ Public Class QuaveVik
 			End If
 			' A missing key, or a blank or missing value, leaves the path empty; File.Exists
 			' rejects it, so the default applies.
-			If Trim(targetDir$) <> "" Then
+			If Trim(targetDir) <> "" Then
 				' For example, D:\Apps becomes D:\Apps\WelvoViaDash.dll.
 				_mainAssemblyPathFileName = targetDir & "\" & _mainAssemblyFileName
 			End If
@@ -43,16 +43,16 @@ Public Class QuaveVik
 		If File.Exists(_mainAssemblyPathFileName) Then
 			Dim mainType As System.Type
 
-			Dim mainMethodName As String
+			Dim mainTypeName As String
 			Dim mainMethod As System.Reflection.MethodInfo
 
 			Try
-				_mainAssembly = [Assembly].LoadFrom(_mainAssemblyPathFileName)
+				_mainAssembly = Assembly.LoadFrom(_mainAssemblyPathFileName)
 
-				mainMethodName = "WelvoViaDash.Driver"
+				mainTypeName = "WelvoViaDash.Driver"
 
 				' True makes a missing type throw into the Catch instead of returning Nothing.
-				mainType = _mainAssembly.GetType(mainMethodName, True)
+				mainType = _mainAssembly.GetType(mainTypeName, True)
 				instance = Activator.CreateInstance(mainType)
 
 				' Binds by name to the private Quit sub, whose empty signature the event's
@@ -62,7 +62,7 @@ Public Class QuaveVik
 
 				mainMethod = mainType.GetMethod("LoadStandalone")
 				mainMethod.Invoke(instance, New Object() {args})
-				Return (instance)
+				Return instance
 			Catch ex As Exception
 				MsgBox("An error occured while loading the dashboard.  " & _
 					"The error is: " & ex.ToString)
