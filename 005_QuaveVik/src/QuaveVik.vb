@@ -23,13 +23,13 @@ Public Class QuaveVik
             ' A missing key, or a blank or missing value, leaves the path empty, so the default
             ' path applies.
             Dim actreg As Microsoft.Win32.RegistryKey = Registry.LocalMachine.OpenSubKey("SOFTWARE\\ACT\\INSTALL", False)
-            Dim deltreePath As String = ""
+            Dim targetDir As String = ""
             If Not actreg Is Nothing Then
-                deltreePath = actreg.GetValue("TLDInstall")
+                targetDir = actreg.GetValue("TLDInstall")
                 actreg.Close()
             End If
-            If Trim(deltreePath) <> "" Then
-                _mainAssemblyPathFileName = deltreePath + "\" + _mainAssemblyFileName
+            If Trim(targetDir) <> "" Then
+                _mainAssemblyPathFileName = targetDir + "\" + _mainAssemblyFileName
             End If
             ' Covers both a blank registry value and a missing file there.
             If Not System.IO.File.Exists(_mainAssemblyPathFileName) Then _mainAssemblyPathFileName = _mainAssemblyDefaultPathFileName
@@ -44,12 +44,12 @@ Public Class QuaveVik
                 _mainAssembly = System.Reflection.Assembly.LoadFrom(_mainAssemblyPathFileName)
                 Dim strTypeName As String = "WelvoViaDash.Driver"
                 ' True makes a missing type throw into the catch instead of returning Nothing.
-                Dim typeOfObject As Type = _mainAssembly.[GetType](strTypeName, True)
+                Dim typeOfObject As Type = _mainAssembly.GetType(strTypeName, True)
                 instance = Activator.CreateInstance(typeOfObject)
                 ' Without a public OnLoad this is Nothing, and Invoke then throws into the
                 ' catch.
-                Dim myRunReportMethod As System.Reflection.MethodInfo = typeOfObject.[GetMethod]("OnLoad")
-                myRunReportMethod.Invoke(instance, New [Object]() {actApp})
+                Dim onLoadMethod As System.Reflection.MethodInfo = typeOfObject.GetMethod("OnLoad")
+                onLoadMethod.Invoke(instance, New Object() {actApp})
             Catch exc As Exception
                 MsgBox("An error occured while loading the dashboard.  The error is: " & exc.ToString())
             End Try
