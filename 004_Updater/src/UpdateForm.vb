@@ -15,7 +15,7 @@ Public Class UpdateForm
         'Add any initialization after the InitializeComponent() call
         Updater = New Updater
         mIsUpdateAvailable = AddressOf Updater.IsUpdateAvailable
-        dIsUpdateAvailableCallback = AddressOf IsUpdateAvailbleCallback
+        dIsUpdateAvailableCallback = AddressOf IsUpdateAvailableCallback
         mUpdate = AddressOf Updater.PerformUpdate
         dUpdateCallback = AddressOf UpdateCallback
     End Sub
@@ -45,7 +45,7 @@ Public Class UpdateForm
 
     Private Sub btnCheckForUpdates_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnCheckForUpdates.Click
         btnCheckForUpdates.Enabled = False
-        ' BeginInvoke returns at once. IsUpdateAvailbleCallback re-enables this button and sets
+        ' BeginInvoke returns at once. IsUpdateAvailableCallback re-enables this button and sets
         ' the status.
         mIsUpdateAvailable.BeginInvoke(dIsUpdateAvailableCallback, Nothing)
         lblStatus.Text = "Checking for available updates..."
@@ -73,7 +73,7 @@ Public Class UpdateForm
 
     End Sub
 
-    Private Sub IsUpdateAvailbleCallback(ByVal ar As IAsyncResult)
+    Private Sub IsUpdateAvailableCallback(ByVal ar As IAsyncResult)
         ' The check ends on a worker thread; the controls are set on the form's own.
         If Me.InvokeRequired Then
             Me.Invoke(dIsUpdateAvailableCallback, ar)
@@ -96,16 +96,16 @@ Public Class UpdateForm
             Me.Invoke(dUpdateCallback, ar)
             Return
         End If
-        Dim b As Boolean = mUpdate.EndInvoke(ar)
+        mUpdate.EndInvoke(ar)
         MsgBox("The update will be complete when the black window closes.  This update application will close automatically when done.")
         ' Closing this form ends Application.Run, or ShowDialog when started from Driver.
         Me.Close()
     End Sub
 
-    Private Sub updaterManager_DownloadStarted(ByVal sender As Object, ByVal e As Microsoft.ApplicationBlocks.Updater.DownloadStartedEventArgs) Handles Updater.DownloadStarted
+    Private Sub Updater_DownloadStarted(ByVal sender As Object, ByVal e As Microsoft.ApplicationBlocks.Updater.DownloadStartedEventArgs) Handles Updater.DownloadStarted
         ' The download events come on the update's worker thread.
         If Me.InvokeRequired Then
-            Me.Invoke(New Action(Of Object, DownloadStartedEventArgs)(AddressOf updaterManager_DownloadStarted), sender, e)
+            Me.Invoke(New Action(Of Object, DownloadStartedEventArgs)(AddressOf Updater_DownloadStarted), sender, e)
             Return
         End If
         pbUpdate.Visible = True
@@ -113,23 +113,23 @@ Public Class UpdateForm
         pbUpdate.Value = 0
     End Sub
 
-    Private Sub updaterManager_DownloadProgress(ByVal sender As Object, ByVal e As Microsoft.ApplicationBlocks.Updater.DownloadProgressEventArgs) Handles Updater.DownloadProgress
+    Private Sub Updater_DownloadProgress(ByVal sender As Object, ByVal e As Microsoft.ApplicationBlocks.Updater.DownloadProgressEventArgs) Handles Updater.DownloadProgress
         If Me.InvokeRequired Then
-            Me.Invoke(New Action(Of Object, DownloadProgressEventArgs)(AddressOf updaterManager_DownloadProgress), sender, e)
+            Me.Invoke(New Action(Of Object, DownloadProgressEventArgs)(AddressOf Updater_DownloadProgress), sender, e)
             Return
         End If
         ' / divides as Double, so 512 of 2048 bytes gives 0.25, shown as 25%. CInt rounds half to
         ' even, so 12.5 becomes 12. A zero total makes CInt throw.
-        lblProgress.Text = CStr(CInt((CType(e, Microsoft.ApplicationBlocks.Updater.BaseDownloadProgressEventArgs).BytesTransferred / CType(e, Microsoft.ApplicationBlocks.Updater.BaseDownloadProgressEventArgs).BytesTotal) * 100)) + "%"
-        pbUpdate.Value = CInt((CType(e, Microsoft.ApplicationBlocks.Updater.BaseDownloadProgressEventArgs).BytesTransferred / CType(e, Microsoft.ApplicationBlocks.Updater.BaseDownloadProgressEventArgs).BytesTotal) * 100)
+        lblProgress.Text = CStr(CInt((e.BytesTransferred / e.BytesTotal) * 100)) + "%"
+        pbUpdate.Value = CInt((e.BytesTransferred / e.BytesTotal) * 100)
         ' DoEvents repaints the label and bar before the next progress event.
         System.Windows.Forms.Application.DoEvents()
     End Sub
 
-    Private Sub updaterManager_DownloadCompleted(ByVal sender As Object, ByVal e As Microsoft.ApplicationBlocks.Updater.ManifestEventArgs) Handles Updater.DownloadCompleted
+    Private Sub Updater_DownloadCompleted(ByVal sender As Object, ByVal e As Microsoft.ApplicationBlocks.Updater.ManifestEventArgs) Handles Updater.DownloadCompleted
     End Sub
 
-    Private Sub updaterManager_ActivationCompleted(ByVal sender As Object, ByVal e As Microsoft.ApplicationBlocks.Updater.ActivationCompleteEventArgs) Handles Updater.ActivationCompleted
+    Private Sub Updater_ActivationCompleted(ByVal sender As Object, ByVal e As Microsoft.ApplicationBlocks.Updater.ActivationCompleteEventArgs) Handles Updater.ActivationCompleted
     End Sub
 
     ''' <summary>
