@@ -1,6 +1,6 @@
 Imports Microsoft.ApplicationBlocks.Updater
 Imports Microsoft.ApplicationBlocks.Updater.Downloaders
-Imports system.Threading
+Imports System.Threading
 Imports System.IO
 Imports System.Diagnostics
 
@@ -33,7 +33,7 @@ Public Class Updater
                         n = 0
                         Dim i As Integer = 0
                         For i = 0 To appManifest.Files.Count - 1
-                            Dim fileA As String
+                            Dim localFile As String
                             ' n, not i, indexes the list: after a Remove the next entry shifts
                             ' into the same slot, so n is decremented to read it next, while i
                             ' still runs the original count.
@@ -42,16 +42,16 @@ Public Class Updater
                             ' A relative manifest location, such as ".", is taken from the
                             ' executable's folder.
                             location = Path.Combine(Path.GetDirectoryName(System.Windows.Forms.Application.ExecutablePath), location)
-                            fileA = location + "\" + fileEntry.Source
-                            If (File.Exists(fileA)) Then
-                                Dim versionA As String = Diagnostics.FileVersionInfo.GetVersionInfo(location + "\" + fileEntry.Source).ProductVersion
-                                If versionA <> "" Then
+                            localFile = location + "\" + fileEntry.Source
+                            If (File.Exists(localFile)) Then
+                                Dim productVersion As String = Diagnostics.FileVersionInfo.GetVersionInfo(localFile).ProductVersion
+                                If productVersion <> "" Then
                                     ' The first attribute is compared with the local product
                                     ' version, as version numbers where both are, else as text;
                                     ' a local file at or above it is dropped from the download.
                                     Dim localVersion As Version = Nothing, listedVersion As Version = Nothing
-                                    Dim isCurrent As Boolean = versionA >= fileEntry.Attributes(0).Value
-                                    If Version.TryParse(versionA, localVersion) AndAlso Version.TryParse(fileEntry.Attributes(0).Value, listedVersion) Then isCurrent = localVersion >= listedVersion
+                                    Dim isCurrent As Boolean = productVersion >= fileEntry.Attributes(0).Value
+                                    If Version.TryParse(productVersion, localVersion) AndAlso Version.TryParse(fileEntry.Attributes(0).Value, listedVersion) Then isCurrent = localVersion >= listedVersion
                                     If isCurrent Then
                                         appManifest.Files.Remove(fileEntry)
                                         n -= 1
@@ -62,7 +62,7 @@ Public Class Updater
                                     ' Without a product version, the write time is compared
                                     ' with the first attribute read as a date. A file with an
                                     ' equal or older time stays in the manifest and is counted.
-                                    Dim writetime As Date = File.GetLastWriteTime(fileA)
+                                    Dim writetime As Date = File.GetLastWriteTime(localFile)
                                     If writetime > CDate(fileEntry.Attributes(0).Value) Then
                                         appManifest.Files.Remove(fileEntry)
                                         n -= 1
