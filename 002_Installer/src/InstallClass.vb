@@ -31,7 +31,7 @@ Imports System.Configuration.Install
                         ' the original in place.
                         System.IO.File.Move(sFile, sPath + "\Old\" + System.IO.Path.GetFileName(sFile))
                     End If
-                Catch sError As Exception
+                Catch
                 End Try
             Next
         End If
